@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" CodeFile="SummaryDisplayOrder.aspx.vb"
+<%@ Page Language="VB" AutoEventWireup="false" CodeBehind="SummaryDisplayOrder.aspx.vb"
     Inherits="EMR_SummaryDisplayOrder" %>
 
 <%@ Import Namespace="System.Globalization" %>

@@ -7,6 +7,7 @@
 <html>
 <head>
     <link href="../Theme/sysatroStyle.css" rel="stylesheet" />
+    <script src="../Scripts/Common.js" type="text/javascript"></script>
     <title>Visit Summary Display Order</title>
     <style type="text/css">
         
@@ -46,6 +47,15 @@
                 <ContentTemplate>
                     <asp:Repeater ID="rptOrder" runat="server">
                         <HeaderTemplate>
+                            <table style="width: 100%;">
+                                <tr>
+                                    <th>Sl.No</th>
+                                    <th style="text-align: left;">Name</th>
+                                    <th>Display</th>
+                                    <th>Print</th>
+                                    <th>Order</th>
+                                    <th>Weightage</th>
+                                </tr>
                         </HeaderTemplate>
                         <ItemTemplate>
                             <tr class="TableData">
@@ -93,10 +103,10 @@
                     <asp:AsyncPostBackTrigger ControlID="btnShow" EventName="ServerClick" />
                 </Triggers>
             </asp:UpdatePanel>
-        <button id="btSave" runat="server" class="NewButton eventSave" style="height: 30px;
+        <button type="button" id="btSave" runat="server" accesskey="S" class="NewButton eventSave" style="height: 30px;
             width: 100px;">
             Save[Alt+S]</button>
-        <button id="btClose" class="NewButton" accesskey="O" style="height: 30px; width: 100px;">
+        <button type="button" id="btClose" onclick="window.close();" class="NewButton" accesskey="O" style="height: 30px; width: 100px;">
             Close[Alt+O]</button>
     </div>
     </form>

@@ -73,9 +73,9 @@ Public Class SummaryDisplayOrderTests
         Dim listed As List(Of String) = Rows()
         fields(listed(0) & "txtorder") = "3"
         fields(listed(0) & "txtWeightage") = "7"
-        fields.Remove(rows(0) & "chkPrintStatus")
+        fields.Remove(listed(0) & "chkPrintStatus")
         fields(listed(2) & "txtorder") = "1"
-        fields.Remove(rows(2) & "chkDispStatus")
+        fields.Remove(listed(2) & "chkDispStatus")
         Post("btSave", "CARD")
         Assert.Contains("ShowSuccess();", html)
 

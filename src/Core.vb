@@ -54,14 +54,16 @@ Namespace Cylaza.Sysatro.CAS.Core
                             "AND s.sdn_type = i.sdc_type AND s.dp_code = @p1 WHERE i.sdc_type = @p0", type, dpCode)
         End Function
 
-        ' Stores all rows in one transaction: a row with serial number 0 is inserted, any other updated.
+        ' Stores all rows in one transaction: a row with serial number 0 is inserted, or updates the
+        ' department's saved item of the type; any other is updated by its serial number.
         Public Function SaveSummaryOrder(ByVal rows As List(Of Domain.SummaryOrderDisplaydto)) As Boolean
             Try
                 Using con As NpgsqlConnection = Connect(), tran As NpgsqlTransaction = con.BeginTransaction()
                     For Each row As Domain.SummaryOrderDisplaydto In rows
                         Command(con, If(row.slno = 0,
                             "INSERT INTO summary_order (sdn_type, dp_code, cmenu_uniqueid, disp_status, print_status, sort_order, weightage) " &
-                            "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6)",
+                            "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6) ON CONFLICT (sdn_type, dp_code, cmenu_uniqueid) " &
+                            "DO UPDATE SET disp_status = @p3, print_status = @p4, sort_order = @p5, weightage = @p6",
                             "UPDATE summary_order SET disp_status = @p3, print_status = @p4, sort_order = @p5, weightage = @p6 WHERE sdn_slno = @p7"),
                             {row.TranStype, row.DpCode, row.UniqueID, row.DisplayStatus, row.PrintStatus, CInt(row.SortOrder), row.Weightage, row.slno}).ExecuteNonQuery()
                     Next

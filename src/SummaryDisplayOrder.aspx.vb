@@ -140,6 +140,8 @@ Public Class EMR_SummaryDisplayOrder
             ' A type of "0" or an empty department binds an empty table instead of querying.
             If (cmbType.Text <> "0") And (cmbDepartment.SelectedValue <> "") Then
                 dt = objSetBll.GetTreatmentSummaryOrder(cmbType.Text, "", cmbDepartment.SelectedValue)
+                ViewState("DpCode") = cmbDepartment.SelectedValue
+                ViewState("TranStype") = cmbType.SelectedValue
                 ' Select with an empty filter returns all rows as a DataRow array sorted on
                 ' SortOrder.
                 rptOrder.DataSource = dt.Select("", "SortOrder")
@@ -191,13 +193,13 @@ Public Class EMR_SummaryDisplayOrder
                     objSummaryOrder.SortOrder = CStr(Val(CType(.Items.Item(i).FindControl("txtorder"), HtmlInputText).Value))
                     objSummaryOrder.UniqueID = CType(.Items.Item(i).FindControl("txtUniqueID"), HtmlInputText).Value
                     objSummaryOrder.Weightage = CInt(Val(CType(.Items.Item(i).FindControl("txtWeightage"), HtmlInputText).Value))
-                    ' Department and type come from the dropdowns at save time, not from the
-                    ' selection that loaded the rows.
-                    objSummaryOrder.DpCode = cmbDepartment.SelectedValue
+                    ' Department and type are those that loaded the rows, not the dropdowns at
+                    ' save time.
+                    objSummaryOrder.DpCode = CStr(ViewState("DpCode"))
                     objSummaryOrder.TransactionName = CType(.Items.Item(i).FindControl("hdnTransactionName"), HtmlInputHidden).Value
                     objSummaryOrder.MenuName = CType(.Items.Item(i).FindControl("hdnMenuName"), HtmlInputHidden).Value
                     objSummaryOrder.EdnType = CType(.Items.Item(i).FindControl("hdnEdnType"), HtmlInputHidden).Value
-                    objSummaryOrder.TranStype = cmbType.SelectedValue
+                    objSummaryOrder.TranStype = CStr(ViewState("TranStype"))
 
 
                     ' Each row's order is checked against every other row, and the first duplicate

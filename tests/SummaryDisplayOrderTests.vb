@@ -76,6 +76,11 @@ Public Class SummaryDisplayOrderTests
         fields.Remove(listed(0) & "chkPrintStatus")
         fields(listed(2) & "txtorder") = "1"
         fields.Remove(listed(2) & "chkDispStatus")
+        ' The rows are saved under the department that listed them, whatever the dropdown says now.
+        Post("btSave", "ORTH")
+        Assert.Contains("ShowSuccess();", html)
+        ' Saving again before Show updates the rows just stored.
+        fields(listed(1) & "txtWeightage") = "2"
         Post("btSave", "CARD")
         Assert.Contains("ShowSuccess();", html)
 
@@ -83,7 +88,7 @@ Public Class SummaryDisplayOrderTests
         Assert.Equal({"Prescription", "Diagnosis", "Vital Signs"}, Column("hdnTransactionName"))
         Assert.Equal({"off", "on", "on"}, Column("chkDispStatus"))
         Assert.Equal({"on", "on", "off"}, Column("chkPrintStatus"))
-        Assert.Equal({"", "", "7"}, Column("txtWeightage"))
+        Assert.Equal({"", "2", "7"}, Column("txtWeightage"))
         Dim serials As String() = Column("hdnSlno")
         Assert.DoesNotContain("0", serials)
 
@@ -92,7 +97,7 @@ Public Class SummaryDisplayOrderTests
         Post("btSave", "CARD")
         Post("btnShow", "CARD")
         Assert.Equal(serials, Column("hdnSlno"))
-        Assert.Equal({"5", "", "7"}, Column("txtWeightage"))
+        Assert.Equal({"5", "2", "7"}, Column("txtWeightage"))
 
         Post("btnShow", "ORTH")
         Assert.Equal({"0", "0", "0"}, Column("hdnSlno"))

@@ -84,7 +84,7 @@
                                         onkeypress=" return numOnly(event)" value='<%# Convert.ToString(Container.DataItem("SortOrder"), CultureInfo.CurrentCulture)%>'
                                         runat="server" />
                                     <input type="text" id="txtUniqueID" style="width: 86%; text-align: right;display:none;"
-                                        runat="server" value='<%# Convert.ToString(Container.DataItem("CMENU_UNIQUEID").ToString(), CultureInfo.CurrentCulture)%>' />
+                                        runat="server" value='<%# Convert.ToString(Container.DataItem("CMENU_UNIQUEID"), CultureInfo.CurrentCulture)%>' />
                                 </td>
                                 <td style="width: 5%;">
                                     <input type="text" id="txtWeightage" style="width: 86%; text-align: right;" maxlength="3"

@@ -186,8 +186,8 @@ Public Class EMR_SummaryDisplayOrder
                     ' CInt rounds a fractional Val result, and a value too large for Integer
                     ' throws. The catch below reports that as a failed save.
                     objSummaryOrder.slno = CInt(Val(CType(.Items.Item(i).FindControl("hdnSlno"), HtmlInputHidden).Value))
-                    objSummaryOrder.DisplayStatus = CStr(IIf(CType(.Items.Item(i).FindControl("chkDispStatus"), HtmlInputCheckBox).Checked = True, "Y", "N"))
-                    objSummaryOrder.PrintStatus = CStr(IIf(CType(.Items.Item(i).FindControl("chkPrintStatus"), HtmlInputCheckBox).Checked = True, "Y", "N"))
+                    objSummaryOrder.DisplayStatus = IIf(CType(.Items.Item(i).FindControl("chkDispStatus"), HtmlInputCheckBox).Checked = True, "Y", "N")
+                    objSummaryOrder.PrintStatus = IIf(CType(.Items.Item(i).FindControl("chkPrintStatus"), HtmlInputCheckBox).Checked = True, "Y", "N")
                     ' Val reads only the leading number, so "007" is stored as "7" and "2a" as
                     ' "2".
                     objSummaryOrder.SortOrder = CStr(Val(CType(.Items.Item(i).FindControl("txtorder"), HtmlInputText).Value))
